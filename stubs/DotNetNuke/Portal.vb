@@ -47,12 +47,10 @@ Public Class ProviderConfiguration
     Public Property DefaultProvider As String
 
     ''' <summary>
-    ''' Reads the configuration section named after the provider type, declared with
-    ''' SingleTagSectionHandler, e.g. &lt;data defaultProvider="..." /&gt;.
+    ''' Reads the appSettings key "(provider type).defaultProvider", e.g. "data.defaultProvider".
     ''' </summary>
     Public Shared Function GetProviderConfiguration(ByVal strProvider As String) As ProviderConfiguration
-        Dim objSection As IDictionary = CType(ConfigurationManager.GetSection(strProvider), IDictionary)
-        Return New ProviderConfiguration With {.DefaultProvider = CStr(objSection("defaultProvider"))}
+        Return New ProviderConfiguration With {.DefaultProvider = ConfigurationManager.AppSettings(strProvider & ".defaultProvider")}
     End Function
 
 End Class
