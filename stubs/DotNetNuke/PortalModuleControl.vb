@@ -4,13 +4,11 @@ Imports System.Web
 Imports System.Web.UI
 
 Public Enum SecurityAccessLevel
-    View
     Edit
 End Enum
 
 Public Class ModuleAction
 
-    Public Property ID As Integer
     Public Property Title As String
     Public Property Url As String
     Public Property Visible As Boolean
@@ -20,10 +18,10 @@ End Class
 Public Class ModuleActionCollection
     Inherits List(Of ModuleAction)
 
-    ' The command, icon, event, security and window arguments are taken and not used: the
-    ' stand-in portal has no sign-in and shows each visible action as a plain link.
+    ' Only the title, link and visibility are kept: the stand-in portal has no sign-in and shows
+    ' each visible action as a plain link.
     Public Overloads Function Add(ByVal ID As Integer, ByVal Title As String, ByVal CmdName As String, ByVal CmdArg As String, ByVal Icon As String, ByVal Url As String, ByVal UseActionEvent As Boolean, ByVal Secure As SecurityAccessLevel, ByVal Visible As Boolean, ByVal NewWindow As Boolean) As ModuleAction
-        Dim objAction As New ModuleAction With {.ID = ID, .Title = Title, .Url = Url, .Visible = Visible}
+        Dim objAction As New ModuleAction With {.Title = Title, .Url = Url, .Visible = Visible}
         MyBase.Add(objAction)
         Return objAction
     End Function
