@@ -6,8 +6,8 @@ Imports System.Text.RegularExpressions
 <Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' Drives the running site (SITE_URL, served from SITE_DIR) as a browser does: a link button click posts every field
-''' of the form, with the button's name as __EVENTTARGET.
+''' Drives the running site (SITE_URL, served from SITE_DIR) as a browser does: a link button
+''' click posts every field of the form, with the button's name as __EVENTTARGET.
 ''' </summary>
 Public Class Browser
 

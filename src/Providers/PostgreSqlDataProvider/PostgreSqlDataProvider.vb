@@ -26,19 +26,15 @@ Public Class PostgreSqlDataProvider
     End Function
 
     Public Overrides Function AddSimpleFeedback(ByVal ModuleId As Integer, ByVal Field1 As String) As Integer
-        Using cmd As NpgsqlCommand = CreateCommand("INSERT INTO SimpleFeedback (ModuleId, Field1) VALUES (@ModuleId, @Field1) RETURNING ItemId", New NpgsqlParameter("ModuleId", ModuleId), New NpgsqlParameter("Field1", Field1))
-            Using cmd.Connection
-                Return CInt(cmd.ExecuteScalar())
-            End Using
-        End Using
+        Return CInt(Execute("INSERT INTO SimpleFeedback (ModuleId, Field1) VALUES (@ModuleId, @Field1) RETURNING ItemId", New NpgsqlParameter("ModuleId", ModuleId), New NpgsqlParameter("Field1", Field1)))
     End Function
 
     Public Overrides Sub UpdateSimpleFeedback(ByVal ItemId As Integer, ByVal Field1 As String)
-        ExecuteNonQuery("UPDATE SimpleFeedback SET Field1 = @Field1 WHERE ItemId = @ItemId", New NpgsqlParameter("ItemId", ItemId), New NpgsqlParameter("Field1", Field1))
+        Execute("UPDATE SimpleFeedback SET Field1 = @Field1 WHERE ItemId = @ItemId", New NpgsqlParameter("ItemId", ItemId), New NpgsqlParameter("Field1", Field1))
     End Sub
 
     Public Overrides Sub DeleteSimpleFeedback(ByVal ItemID As Integer)
-        ExecuteNonQuery("DELETE FROM SimpleFeedback WHERE ItemId = @ItemId", New NpgsqlParameter("ItemId", ItemID))
+        Execute("DELETE FROM SimpleFeedback WHERE ItemId = @ItemId", New NpgsqlParameter("ItemId", ItemID))
     End Sub
 
     ' A command on a newly opened connection.
@@ -55,13 +51,14 @@ Public Class PostgreSqlDataProvider
         Return CreateCommand(sql, parameters).ExecuteReader(CommandBehavior.CloseConnection)
     End Function
 
-    Private Sub ExecuteNonQuery(ByVal sql As String, ByVal ParamArray parameters() As NpgsqlParameter)
+    ' Runs the command on a connection of its own; returns the first column of the first row, if any.
+    Private Function Execute(ByVal sql As String, ByVal ParamArray parameters() As NpgsqlParameter) As Object
         Using cmd As NpgsqlCommand = CreateCommand(sql, parameters)
             Using cmd.Connection
-                cmd.ExecuteNonQuery()
+                Return cmd.ExecuteScalar()
             End Using
         End Using
-    End Sub
+    End Function
 
 End Class
 
