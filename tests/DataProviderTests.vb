@@ -1,3 +1,4 @@
+Imports System.Configuration
 Imports System.Web
 Imports PRIRIMEX.DNN.Modules.SimpleFeedback.Business
 Imports Xunit
@@ -8,15 +9,17 @@ Imports Xunit
 ''' </summary>
 Public Class DataProviderTests
 
-    <Fact>
-    Public Sub ControllerKeepsItemsPerModule()
+    Public Sub New()
         ' DataProvider.Instance caches through HttpContext.Current, which needs these under Mono;
         ' the last makes Mono read the configuration from the web.config in .appPath.
         AppDomain.CurrentDomain.SetData(".appPath", Browser.SiteDir)
         AppDomain.CurrentDomain.SetData(".appVPath", "/")
         AppDomain.CurrentDomain.SetData(".:!MonoAspNetHostedApp!:.", "yes")
         HttpContext.Current = New HttpContext(New HttpRequest("", "http://localhost/", ""), New HttpResponse(New IO.StringWriter()))
+    End Sub
 
+    <Fact>
+    Public Sub ControllerKeepsItemsPerModule()
         Dim controller As New SimpleFeedbackController
         Dim moduleId As Integer = New Random().Next(1000, 1000000000)
         Dim first As Integer = controller.Add(New SimpleFeedbackInfo With {.ModuleId = moduleId, .Field1 = "first"})
@@ -34,6 +37,18 @@ Public Class DataProviderTests
         Assert.DoesNotContain(first, rest)
         Assert.Contains(second, rest)
         Assert.Contains(other, rest)
+    End Sub
+
+    <Fact>
+    Public Sub InstanceTellsWhyTheProviderDoesNotLoad()
+        HttpContext.Current.Cache.Remove("PRIRIMEX.DNN.Modules.SimpleFeedback.Data.dataprovider")
+        ConfigurationManager.AppSettings("data.defaultProvider") = "MissingDataProvider"
+        Try
+            Dim ex As Exception = Assert.Throws(Of InvalidOperationException)(Function() Data.DataProvider.Instance())
+            Assert.Contains("MissingDataProvider", ex.InnerException.Message)
+        Finally
+            ConfigurationManager.AppSettings("data.defaultProvider") = "PostgreSqlDataProvider"
+        End Try
     End Sub
 
 End Class

@@ -55,10 +55,11 @@ Public MustInherit Class DataProvider
                 ' add the constructor to the cache
                 cache.Insert(key, objDataProviderType.GetConstructor(Type.EmptyTypes))
             Catch ex As Exception
+                Throw New InvalidOperationException("The data provider could not be loaded, or it has no public parameterless constructor.", ex)
             End Try
         End If
         ' The provider class needs a public parameterless constructor. If loading failed above,
-        ' nothing was cached and the lookup runs again on the next call.
+        ' nothing was cached, the error was thrown, and the lookup runs again on the next call.
         Return CType(CType(cache(key), ConstructorInfo).Invoke(Nothing), DataProvider)
 
     End Function
