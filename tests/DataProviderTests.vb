@@ -41,13 +41,14 @@ Public Class DataProviderTests
 
     <Fact>
     Public Sub InstanceTellsWhyTheProviderDoesNotLoad()
+        Dim configured As String = ConfigurationManager.AppSettings("data.defaultProvider")
         HttpContext.Current.Cache.Remove("PRIRIMEX.DNN.Modules.SimpleFeedback.Data.dataprovider")
         ConfigurationManager.AppSettings("data.defaultProvider") = "MissingDataProvider"
         Try
             Dim ex As Exception = Assert.Throws(Of InvalidOperationException)(Function() Data.DataProvider.Instance())
             Assert.Contains("MissingDataProvider", ex.InnerException.Message)
         Finally
-            ConfigurationManager.AppSettings("data.defaultProvider") = "PostgreSqlDataProvider"
+            ConfigurationManager.AppSettings("data.defaultProvider") = configured
         End Try
     End Sub
 
