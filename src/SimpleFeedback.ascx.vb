@@ -86,7 +86,7 @@ Public Class SimpleFeedback
         ' This local hides the field of the same name, so the loop leaves the posted selection
         ' alone.
         Dim CurrentRecipient As String
-        Dim ActorRecipients As String = CStr(Settings("EmailRecipients"))
+        Dim AllRecipients As String = CStr(Settings("EmailRecipients"))
         Dim portalDomain As String = CStr(Settings("EmailDomain"))
         ' A missing or empty EmailDomain setting falls back to the portal address's domain.
         If portalDomain Is Nothing Then
@@ -96,10 +96,10 @@ Public Class SimpleFeedback
                 portalDomain = GetEmailSettingsDomain()
             End If
         End If
-        If Not ActorRecipients Is Nothing Then
+        If Not AllRecipients Is Nothing Then
             ' Entries are separated by ";"; empty ones, such as from a trailing ";", are
             ' skipped.
-            For Each CurrentRecipient In ActorRecipients.Split(";"c)
+            For Each CurrentRecipient In AllRecipients.Split(";"c)
                 If CurrentRecipient <> "" Then
                     Dim rcptCompleto As String
                     If CurrentRecipient.IndexOf("@"c) > 0 Then
