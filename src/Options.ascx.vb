@@ -86,7 +86,7 @@ Public Class SimpleFeedbackOptions
 
         If Not (emailRecStr Is Nothing) Then
             'convert each address/name pair to string array
-            arrVal = emailRecStr.Split(CType(";", Char))
+            arrVal = emailRecStr.Split(";"c)
 
             For x = 0 To arrVal.Length - 1
                 strVal = arrVal(x)
@@ -115,7 +115,7 @@ Public Class SimpleFeedbackOptions
 
         If Not (subjectsStr Is Nothing) Then
 
-            arrVal = subjectsStr.Split(CType(";", Char))
+            arrVal = subjectsStr.Split(";"c)
             For x = 0 To arrVal.Length - 1
                 strVal = arrVal(x)
 

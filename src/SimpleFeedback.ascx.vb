@@ -153,10 +153,10 @@ Public Class SimpleFeedback
             Dim _portalSettings As PortalSettings = CType(HttpContext.Current.Items("PortalSettings"), PortalSettings)
             Dim moduleSettings As Hashtable = PortalSettings.GetModuleSettings(ModuleId)
             Dim emailTo As String
-            emailTo = CType(EmailRecipient.SelectedValue, String)
+            emailTo = EmailRecipient.SelectedValue
             ' No selected recipient sends to the portal address instead.
-            If emailTo = "" Then emailTo = CType(_portalSettings.Email, String)
-            Dim mailSubject As String = CType(EmailSubject.SelectedValue, String)
+            If emailTo = "" Then emailTo = _portalSettings.Email
+            Dim mailSubject As String = EmailSubject.SelectedValue
             If mailSubject Is Nothing Then
                 mailSubject = "No Subject"
             End If
